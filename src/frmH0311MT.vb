@@ -348,7 +348,6 @@ Public Class frmH0311MT
         Select Case KeyIndex
             Case 1
                 gFrmプリント範囲.Close()
-                Me.Close()
             Case 3
             Case 5
                 If 0 < GetPrintData(dtbTable) Then
