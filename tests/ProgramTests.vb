@@ -193,6 +193,15 @@ INSERT INTO SITZM VALUES (1, 20240107, 1, 1, 20, 3, 20240107, 1003, 1, 0, 5, 0, 
         Assert.Contains("駅前店", strText)
         Assert.Contains("みかん", strText)
         Assert.DoesNotContain("山田商事", strText)
+        Assert.Contains("売単価", strText)
+        ' 上代印字しない hides the retail columns.
+        strText = Print(Sub()
+                            gFrmプリント範囲.txt店舗From.Text = "2"
+                            gFrmプリント範囲.chk2_1.Checked = True
+                        End Sub)
+        Assert.Contains("みかん", strText)
+        Assert.DoesNotContain("売単価", strText)
+        Assert.DoesNotContain("180", strText)
     End Sub
 
     <Fact>
@@ -259,6 +268,28 @@ INSERT INTO SITZM VALUES (1, 20240107, 1, 1, 20, 3, 20240107, 1003, 1, 0, 5, 0, 
                                    Press(7)
                                    Assert.Equal("PDFファイルを指定してください。", Msg())
                                End Sub)
+    End Sub
+
+    ' Layout 4: the tax of each rate's sum (8 % before the switch date, 10 % from it; TAXKUBN 2 in
+    ' none) cut in the database's mode, and the slip padded to 15 rows; without a switch date all is 8 %.
+    <Fact>
+    Public Sub Layout4TaxAndPadding()
+        Dim act As Action = Sub()
+                                gintRptType = 4
+                                gFrmプリント範囲.txtレポートFrom.Text = "1001"
+                                gFrmプリント範囲.txtレポートTo.Text = "1001"
+                            End Sub
+        Dim strPages() As String = Print(act).Split(ChrW(12))
+        Assert.Matches("8\.0% 10\.0% \)\s+-94\n", strPages(0))
+        Dim lstRule As List(Of Integer) = strPages(0).Split(vbLf).Select(Function(l, i) If(l.StartsWith("-----"), i, -1)).Where(Function(i) i >= 0).ToList()
+        Assert.Equal(16, lstRule(1) - lstRule(0))
+        Assert.Equal(2, strPages.Length)
+        Sql("UPDATE TAXMF SET ZDATE = 0")
+        Try
+            Assert.Matches("\( 8\.0% \)\s+-82\n", Print(act))
+        Finally
+            Sql("UPDATE TAXMF SET ZDATE = 20191001")
+        End Try
     End Sub
 
     ' Round and AmountToTax: 切り捨て, 四捨五入 and 切り上げ act on the magnitude, so a return's
