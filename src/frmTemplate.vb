@@ -58,7 +58,7 @@ Public Class frmTemplate
             For Each xRow As XElement In .Elements("範囲")
                 Dim txtRow() As TextBox = dicRow(xRow.@名称)
                 Dim intShow As Integer = CInt(xRow.@表示)
-                Dim blnDate As Boolean = xRow.@名称.EndsWith("日") OrElse xRow.@名称 = "日付"
+                Dim blnDate As Boolean = xRow.@日付 = "1"
                 With gudt項目Data(CInt(xRow.@No))
                     .mlngInitFrom = CLng(xRow.@From)
                     .mlngInitTo = CLng(xRow.@To)
