@@ -496,12 +496,14 @@ Public Class frmH0311MT
             .subFkey_Function()
         End With
 
-        ' GetToDataTable returns -1 on error and 0 when no rows match. Both take this branch, and
-        ' callers act only on a positive count.
+        ' GetToDataTable returns -1 on error and 0 when no rows match. Both take this branch, each
+        ' with its own message, and callers act only on a positive count.
         GetPrintData = GetToDataTable(strSQL, dtbTable)
         If GetPrintData <= 0 Then
             With gobjCommDB
-                If .FncGET_MSG(15, 15) Then
+                If GetPrintData < 0 Then
+                    gFrmプリント範囲.CntFP.mcntFPstrMsg = "データの抽出に失敗しました。"
+                ElseIf .FncGET_MSG(15, 15) Then
                     gFrmプリント範囲.CntFP.mcntFPstrMsg = .mstrMsg_1
                 End If
             End With
@@ -717,9 +719,9 @@ Public Class frmH0311MT
 
 
         Catch ex As Exception
-            ' On failure only the SQL is logged, and -1 signals the error to callers. The reader
-            ' and command are still closed below.
-            gobjCommDB.psbログ出力ERR(gstrPGMID, strSQL, Nothing)
+            ' On failure the SQL and the error are logged, and -1 signals the error to callers. The
+            ' reader and command are still closed below.
+            gobjCommDB.psbログ出力ERR(gstrPGMID, strSQL, ex)
             GetToDataTable = -1
         End Try
 
