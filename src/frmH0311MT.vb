@@ -527,16 +527,16 @@ Public Class frmH0311MT
             ' its padding.
             Dim temp As DataTable = dtbTable.Clone()
             ' 匿名型の射影
-            Dim groupsBySeikyuuKubn = dtbTable.AsEnumerable().GroupBy(Function(r) New With {Key .KUBN = CInt(r("KUBN")), Key .TENPO = CInt(r("TENPO")), Key .SIIRE = CInt(r("SIIRE")), Key .DDATE = CInt(r("DDATE")), Key .DENP = CInt(r("DENP"))})
-            For Each there In groupsBySeikyuuKubn
+            Dim groupsBySlip = dtbTable.AsEnumerable().GroupBy(Function(r) New With {Key .KUBN = CInt(r("KUBN")), Key .TENPO = CInt(r("TENPO")), Key .SIIRE = CInt(r("SIIRE")), Key .DDATE = CInt(r("DDATE")), Key .DENP = CInt(r("DENP"))})
+            For Each slip In groupsBySlip
 
-                Dim Amount10 As Decimal = 0
-                Dim Amount8 As Decimal = 0
                 Dim Amount5 As Decimal = 0
-                Dim Rate10 As Decimal = 0
-                Dim Rate8 As Decimal = 0
+                Dim Amount8 As Decimal = 0
+                Dim Amount10 As Decimal = 0
                 Dim Rate5 As Decimal = 0
-                For Each row In there
+                Dim Rate8 As Decimal = 0
+                Dim Rate10 As Decimal = 0
+                For Each row In slip
                     Dim Sdate As Integer = CInt(row("SSDATE"))
                     Dim Zkubn As Integer = CInt(row("TAXKUBN"))
                     Dim Kosu As Decimal = CDec(row("KOSU"))
@@ -552,14 +552,14 @@ Public Class frmH0311MT
                     row("DKEIN") = Dkein
                     row("UKEIN") = Ukein
                     With gFrmプリント範囲
-                        ' Rows whose SSDATE is before 20140401 go into the Amount10/Rate10 bucket
-                        ' at a fixed 5. Later rows go into the Rate8 or Rate5 bucket, depending on
+                        ' Rows whose SSDATE is before 20140401 go into the Amount5/Rate5 bucket
+                        ' at a fixed 5. Later rows go into the Rate8 or Rate10 bucket, depending on
                         ' the tax master switch date. Rows with TAXKUBN 2 add to no bucket but are
                         ' still printed.
                         If Sdate < 20140401 Then
                             If Zkubn <> 2 Then
-                                Amount10 = Amount10 + Dkein
-                                Rate10 = 5
+                                Amount5 = Amount5 + Dkein
+                                Rate5 = 5
                             End If
                         Else
                             ' A ZDATE of 0 means no switch date is set, so every later row uses
@@ -571,8 +571,8 @@ Public Class frmH0311MT
                                 End If
                             Else
                                 If Zkubn <> 2 Then
-                                    Amount5 = Amount5 + Dkein
-                                    Rate5 = .gudtTaxmfInfo.mdecRITU2
+                                    Amount10 = Amount10 + Dkein
+                                    Rate10 = .gudtTaxmfInfo.mdecRITU2
                                 End If
                             End If
                         End If
@@ -580,39 +580,39 @@ Public Class frmH0311MT
                 Next
 
                 Dim taxUkein As Decimal = 0
-                Dim str As String = String.Empty
+                Dim zeirituNm As String = String.Empty
                 ' A bucket is taxed and labelled only when one of its rows set a non-zero rate. A
                 ' group made only of TAXKUBN 2 rows gets a tax of 0 and a label of just ")".
-                If (Rate10 > 0) Then
-                    taxUkein = taxUkein + AmountToTax(Amount10, Rate10)
+                If (Rate5 > 0) Then
+                    taxUkein = taxUkein + AmountToTax(Amount5, Rate5)
                     ' The label lists each rate used, for example "5.0% 8.0% ". The closing ")" is
                     ' appended when the rows are written below.
-                    str += Rate10.ToString("0.0") + "% "
+                    zeirituNm += Rate5.ToString("0.0") + "% "
                 End If
 
                 If (Rate8 > 0) Then
                     taxUkein = taxUkein + AmountToTax(Amount8, Rate8)
-                    str += Rate8.ToString("0.0") + "% "
+                    zeirituNm += Rate8.ToString("0.0") + "% "
                 End If
 
-                If (Rate5 > 0) Then
-                    taxUkein = taxUkein + AmountToTax(Amount5, Rate5)
-                    str += Rate5.ToString("0.0") + "% "
+                If (Rate10 > 0) Then
+                    taxUkein = taxUkein + AmountToTax(Amount10, Rate10)
+                    zeirituNm += Rate10.ToString("0.0") + "% "
                 End If
                 ' Holds the slip's last detail row after the loop. The blank rows copy their
                 ' header, address and total fields from it. A group always has at least one row,
                 ' so it is never Nothing when read below.
-                Dim hako As DataRow = Nothing
-                For Each row In there
+                Dim lastRow As DataRow = Nothing
+                For Each row In slip
                     ' For this layout, this replaces the TAXKIN read from the slip header with the
                     ' tax computed from the lines. The same value goes on every row of the slip.
                     row("TAXKIN") = taxUkein
-                    row("ZEIRITU_NM") = str + ")"
+                    row("ZEIRITU_NM") = zeirituNm + ")"
                     temp.ImportRow(row)
-                    hako = row
+                    lastRow = row
                 Next
 
-                Dim count As Integer = Enumerable.Count(there)
+                Dim count As Integer = Enumerable.Count(slip)
                 Const MAX_ROW_COUNT As Integer = 15
 
                 ' Number of blank rows that fill the slip's last page of MAX_ROW_COUNT lines. With
@@ -624,30 +624,30 @@ Public Class frmH0311MT
 
                     For Each i As Integer In Enumerable.Range(0, n)
                         '空行の追加
-                        Dim tran_row As DataRow = temp.NewRow()
-                        tran_row("KUBN") = there.Key.KUBN
-                        tran_row("TENPO") = there.Key.TENPO
-                        tran_row("SIIRE") = there.Key.SIIRE
-                        tran_row("DDATE") = there.Key.DDATE
-                        tran_row("DENP") = there.Key.DENP
-                        tran_row("TENPO_NM") = hako("TENPO_NM")
-                        tran_row("SIIRE_NM") = hako("SIIRE_NM")
-                        tran_row("TANTO_NM") = hako("TANTO_NM")
-                        tran_row("MEMO") = hako("MEMO")
-                        tran_row("TDKEIN") = hako("TDKEIN")
-                        tran_row("TAXKIN") = hako("TAXKIN")
-                        tran_row("ZEIRITU_NM") = hako("ZEIRITU_NM")
-                        tran_row("TENPO_ZIPCD") = hako("TENPO_ZIPCD")
-                        tran_row("TENPO_ADDR1") = hako("TENPO_ADDR1")
-                        tran_row("TENPO_ADDR2") = hako("TENPO_ADDR2")
-                        tran_row("TENPO_TEL") = hako("TENPO_TEL")
-                        tran_row("TENPO_FAX") = hako("TENPO_FAX")
-                        tran_row("SIIRE_ZIPCD") = hako("SIIRE_ZIPCD")
-                        tran_row("SIIRE_ADDR1") = hako("SIIRE_ADDR1")
-                        tran_row("SIIRE_ADDR2") = hako("SIIRE_ADDR2")
-                        tran_row("SIIRE_TEL") = hako("SIIRE_TEL")
-                        tran_row("SIIRE_FAX") = hako("SIIRE_FAX")
-                        temp.Rows.Add(tran_row)
+                        Dim blankRow As DataRow = temp.NewRow()
+                        blankRow("KUBN") = slip.Key.KUBN
+                        blankRow("TENPO") = slip.Key.TENPO
+                        blankRow("SIIRE") = slip.Key.SIIRE
+                        blankRow("DDATE") = slip.Key.DDATE
+                        blankRow("DENP") = slip.Key.DENP
+                        blankRow("TENPO_NM") = lastRow("TENPO_NM")
+                        blankRow("SIIRE_NM") = lastRow("SIIRE_NM")
+                        blankRow("TANTO_NM") = lastRow("TANTO_NM")
+                        blankRow("MEMO") = lastRow("MEMO")
+                        blankRow("TDKEIN") = lastRow("TDKEIN")
+                        blankRow("TAXKIN") = lastRow("TAXKIN")
+                        blankRow("ZEIRITU_NM") = lastRow("ZEIRITU_NM")
+                        blankRow("TENPO_ZIPCD") = lastRow("TENPO_ZIPCD")
+                        blankRow("TENPO_ADDR1") = lastRow("TENPO_ADDR1")
+                        blankRow("TENPO_ADDR2") = lastRow("TENPO_ADDR2")
+                        blankRow("TENPO_TEL") = lastRow("TENPO_TEL")
+                        blankRow("TENPO_FAX") = lastRow("TENPO_FAX")
+                        blankRow("SIIRE_ZIPCD") = lastRow("SIIRE_ZIPCD")
+                        blankRow("SIIRE_ADDR1") = lastRow("SIIRE_ADDR1")
+                        blankRow("SIIRE_ADDR2") = lastRow("SIIRE_ADDR2")
+                        blankRow("SIIRE_TEL") = lastRow("SIIRE_TEL")
+                        blankRow("SIIRE_FAX") = lastRow("SIIRE_FAX")
+                        temp.Rows.Add(blankRow)
                     Next
 
                 End If
