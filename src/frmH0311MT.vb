@@ -45,7 +45,6 @@ Public Class frmH0311MT
     'フォーム起動
     Private Sub frmH0311MT_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim strMsg As String = ""
-        Dim intMsg As Integer = 0
         Dim strIniName As String
 
         strIniName = Application.StartupPath & "\INI\H0311MT_仕入印刷.xml"
@@ -133,7 +132,6 @@ Public Class frmH0311MT
 #Region "CSV処理"
 #Region "CSV書出"
     Private Sub subＣＳＶ書出処理(ByRef dtbTable As DataTable)
-        Dim strFileName As String
         Dim intStatus As Integer
 
         With gobjCommDB
@@ -159,7 +157,6 @@ Public Class frmH0311MT
         gobjCommDB.mstrCSV_Write_Filter_Chk = ".CSV"
         gobjCommDB.pfcCSV_Write_Main()
 
-        strFileName = gobjCommDB.mstrCSV_Write_File_Name
         intStatus = gobjCommDB.mintCSV_Write_Status
 
         ' Status 0 means a file was chosen. 1 and 2 report dialog outcomes through messages 21 and
@@ -340,7 +337,7 @@ Public Class frmH0311MT
     ''' </summary>
     Public Sub gFrmプリント範囲_Out(ByVal KeyIndex As Integer) Handles mFrmプリント範囲.Frmプリント範囲_Out
         Dim dtbTable As New DataTable
-        Dim intPageCnt As Integer
+        Dim intStatus As Integer
         Dim rpt入庫 As SectionReport
         Dim rpt入庫伝票 As SectionReport
         Dim strPrinterName As String
@@ -429,8 +426,8 @@ Public Class frmH0311MT
                 If 0 < GetPrintData(dtbTable) Then
                     ' The file is written only when the save dialog returns status 0. Any other
                     ' status has already been reported by subPDFFile_Out.
-                    intPageCnt = subPDFFile_Out()
-                    If intPageCnt = 0 Then
+                    intStatus = subPDFFile_Out()
+                    If intStatus = 0 Then
                         If gintRptType = 1 Then
                             rpt返品 = New rptQUARORIO()
                         ElseIf gintRptType = 2 Then
@@ -955,7 +952,6 @@ Public Class frmH0311MT
         gobjCommDB.mstrCSV_Write_Filter_Chk = ".PDF"
         gobjCommDB.pfcCSV_Write_Main()
 
-        Dim strFileName As String = gobjCommDB.mstrCSV_Write_File_Name
         Dim intStatus As Integer = gobjCommDB.mintCSV_Write_Status
         ' The status is returned to the caller, which exports only on 0. The status 0 message is
         ' shown before the file is actually written.
