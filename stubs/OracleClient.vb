@@ -27,10 +27,6 @@ Namespace Oracle.DataAccess.Client
         Public Sub Open()
             mcnn.Open()
         End Sub
-
-        Public Sub Close()
-            mcnn.Close()
-        End Sub
     End Class
 
     Public Class OracleParameter
